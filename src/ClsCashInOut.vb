@@ -34,7 +34,7 @@ Public Class ClsCashInOut
 
         Try
 
-            Dim dtId As New DataTable
+            Dim dtId As DataTable
             Dim maxID As Integer
 
             dtId = objDB.List("select max(productdeptid)as maxid from cashoutproductdept", objCnn)
@@ -98,7 +98,7 @@ Public Class ClsCashInOut
     Public Shared Function InsertCashSubDept(ByVal objDB As POSMySQL.POSControl.CDBUtil, ByVal objCnn As MySqlConnection, ByVal ProductDeptID As Integer, ByVal ProductCode As String, ByVal ProductName As String, ByVal CashType As Integer, ByVal Ordering As Integer, ByVal ProductDesp As String, ByRef resultText As String) As Boolean
 
 
-        Dim dtid As New DataTable
+        Dim dtid As DataTable
         Dim maxid As Integer
         Dim strSQL As String = ""
 
